@@ -16,7 +16,7 @@ Public Module DoAssociation
         Else
             ' The inner exception lists each property's value to show which one failed the
             ' check.
-            Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon" & Type.Icon))
+            Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon: " & Type.Icon))
         End If
     End Sub
     Public Sub Associate(ByVal Type As FileType, ByVal App As Program, Optional ByVal ExtraCommands As String = Nothing)
@@ -28,7 +28,7 @@ Public Module DoAssociation
             ' This is reached only after all four registry writes succeed.
             App.RaiseAssociated()
         Else
-            Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon" & Type.Icon))
+            Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon: " & Type.Icon))
         End If
     End Sub
     Public Sub Associate(ByVal Types() As FileType, ByVal ExeFile As String, Optional ByVal ExtraCommands As String = Nothing)
@@ -41,7 +41,7 @@ Public Module DoAssociation
                 My.Computer.Registry.ClassesRoot.CreateSubKey(Type.Name).SetValue("", Type.Description)
                 My.Computer.Registry.ClassesRoot.CreateSubKey(Type.Name & "\DefaultIcon").SetValue("", Type.Icon, Microsoft.Win32.RegistryValueKind.String)
             Else
-                Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon" & Type.Icon))
+                Throw New Exception("One or more of the FileType's properties are invalid. See innerexception for deatails.", New Exception("Type.Name: " & Type.Name & vbCrLf & "Type.Extension: " & Type.Extension & vbCrLf & "Type.Description: " & Type.Description & vbCrLf & "Type.Icon: " & Type.Icon))
             End If
         Next
     End Sub
