@@ -86,8 +86,9 @@ Public Module DoAssociation
             Try
                 ' Any failure, such as a missing file or denied access, is rethrown as "Not a
                 ' file." with the cause as the inner exception.
-                Dim Str As New System.IO.StreamReader(File)
-                ReturnVar(i) = Str.ReadToEnd
+                Using Str As New System.IO.StreamReader(File)
+                    ReturnVar(i) = Str.ReadToEnd
+                End Using
             Catch ex As Exception
                 Throw New Exception("Not a file.", ex)
             End Try
@@ -101,8 +102,9 @@ Public Module DoAssociation
         Dim i As Integer = 0
         For Each File As String In FilePaths
             Try
-                Dim Str As New System.IO.StreamReader(File)
-                ReturnVar(i) = Str.ReadToEnd
+                Using Str As New System.IO.StreamReader(File)
+                    ReturnVar(i) = Str.ReadToEnd
+                End Using
             Catch ex As Exception
                 Throw New Exception("Not a file.", ex)
             End Try

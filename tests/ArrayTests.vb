@@ -14,7 +14,9 @@ Public Class ArrayTests
             File.WriteAllText(Second, "second")
             Dim Expected As String() = {"first" & vbLf & "text", "second"}
             Assert.Equal(Expected, WriteFileContentsToArray({First, Second}))
+            File.WriteAllText(First, Expected(0))
             Assert.Equal(Expected, WriteFileContentsToArray(New ReadOnlyCollection(Of String)({First, Second})))
+            File.WriteAllText(First, Expected(0))
         Finally
             File.Delete(First)
             File.Delete(Second)
